@@ -21,6 +21,12 @@ Public Class DialogRegistry
     End Sub
 
     ''' <summary>
+    ''' The kind of an OpenWithProgids entry: REG_NONE on Windows. Mono's registry has no REG_NONE,
+    ''' so there the entry is an empty REG_BINARY value; only its name is read.
+    ''' </summary>
+    Private Shared ReadOnly kindProgID As RegistryValueKind = If(Environment.OSVersion.Platform = PlatformID.Win32NT, RegistryValueKind.None, RegistryValueKind.Binary)
+
+    ''' <summary>
     ''' A value of 1 makes MakeAssociation return early, skipping Explorer\FileExts and the shell
     ''' notice, when nothing under Software\Classes had to change.
     ''' </summary>
@@ -208,13 +214,13 @@ Public Class DialogRegistry
 
 
         ' This makes a zero-length array. Each OpenWithProgids entry is written as an empty
-        ' REG_NONE value, because Windows reads only the value name as a ProgID.
+        ' REG_NONE value (kindProgID), because Windows reads only the value name as a ProgID.
         ReDim byteArray(-1)
         xKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts", True)
         If xKey.OpenSubKey(sExt) Is Nothing Then
             Dim tempKey As RegistryKey = xKey.CreateSubKey(sExt)
             tempKey.SetValue("", sProgID)
-            tempKey.CreateSubKey("OpenWithProgids").SetValue(sProgID, byteArray, RegistryValueKind.None)
+            tempKey.CreateSubKey("OpenWithProgids").SetValue(sProgID, byteArray, kindProgID)
             iDone = 1
         Else
             With xKey.OpenSubKey(sExt, True)
@@ -222,10 +228,10 @@ Public Class DialogRegistry
                 ' when nothing else changes.
                 .SetValue("", sProgID)
                 If .OpenSubKey("OpenWithProgids") Is Nothing Then
-                    .CreateSubKey("OpenWithProgids").SetValue(sProgID, byteArray, RegistryValueKind.None)
+                    .CreateSubKey("OpenWithProgids").SetValue(sProgID, byteArray, kindProgID)
                     iDone = 1
                 ElseIf (.OpenSubKey("OpenWithProgids").GetValue(sProgID, "N").ToString = "N") Then
-                    .OpenSubKey("OpenWithProgids", True).SetValue(sProgID, byteArray, RegistryValueKind.None)
+                    .OpenSubKey("OpenWithProgids", True).SetValue(sProgID, byteArray, kindProgID)
                     iDone = 1
                 End If
             End With
@@ -269,7 +275,7 @@ Public Class DialogRegistry
             Try
                 xKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts", True).CreateSubKey(sExt)
                 iStep = 16
-                xKey.CreateSubKey("OpenWithProgids").SetValue(sProgID, byteArray, RegistryValueKind.None)
+                xKey.CreateSubKey("OpenWithProgids").SetValue(sProgID, byteArray, kindProgID)
                 iStep = 18
             Catch ex As Exception
                 MsgBox("Failed to associate file extention " & sExt & " to this application." & vbCrLf & vbCrLf & ex.Message, vbInformation, "不能建立文件关联")
@@ -296,7 +302,7 @@ Public Class DialogRegistry
                 Try2OpenWithProgID = iStep
                 Exit Function
             Else
-                xKey.CreateSubKey("OpenWithProgids").SetValue(sProgID, byteArray, RegistryValueKind.None)
+                xKey.CreateSubKey("OpenWithProgids").SetValue(sProgID, byteArray, kindProgID)
                 iStep = 18
             End If
         ElseIf (xKey.OpenSubKey("OpenWithProgids").GetValue(sProgID, "N").ToString = "N") Then
@@ -310,7 +316,7 @@ Public Class DialogRegistry
                 Try2OpenWithProgID = iStep
                 Exit Function
             End If
-            xKey.SetValue(sProgID, byteArray, RegistryValueKind.None)
+            xKey.SetValue(sProgID, byteArray, kindProgID)
         End If
 Part6:
         xKey.Close()

@@ -1,0 +1,159 @@
+''' <summary>
+''' Form1's jobs, behind its expiry check: the start itself, then the handlers as the program calls
+''' them once the check is passed.
+''' </summary>
+Public Class Form1Tests
+
+    <Fact>
+    Public Sub Start_ShowsUpgradeMessage_OpensUpdatePage_AndCloses()
+        NewPlace()
+        Dim sMsg As String = ""
+        Using ui As New UiScript
+            ui.Answer("MessageBoxForm", Sub(f)
+                                            sMsg = UiScript.MsgText(f)
+                                            UiScript.Reply(f, DialogResult.OK)
+                                        End Sub)
+            Dim frm As New Form1
+            Application.Run(frm)
+            ui.Check()
+            Assert.True(frm.IsDisposed)
+        End Using
+        Assert.StartsWith("软件版本需要升级", sMsg)
+        Assert.True(LogShows("browser https://www.reader-updates.example"))
+    End Sub
+
+    <Fact>
+    Public Sub OpenPlainXml_ShowsTheFileInTheBrowserWindow()
+        Dim sFile As String = Path.Combine(NewPlace(), "order.xml")
+        File.WriteAllText(sFile, "<?xml version=""1.0""?><Order><No>1</No></Order>")
+        Using ui As New UiScript
+            ui.Answer("FrmBrowser", Sub(f)
+                                        Assert.Equal(0S, Priv(f, "iJob"))
+                                        Assert.Equal(sFile, f.Text)
+                                        f.Close()
+                                    End Sub)
+            CallPrivate(New Form1, "LoadReader", sFile)
+            ui.Check()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ArchiveList_OpensTheChosenInvoice_ElseOffersThePicker()
+        Dim sArchive As String = Path.Combine(NewPlace(), "archive") & "/"
+        Directory.CreateDirectory(sArchive & "2024")
+        SaveQFSettings("Path4Received", sArchive, 2)
+        Dim frm As New Form1
+
+        Using ui As New UiScript
+            ui.Answer("DialogFiles", Sub(f)
+                                         Assert.Equal(10S, Priv(f, "iJob"))
+                                         f.Close()
+                                     End Sub)
+            CallPrivate(frm, "ShowListOrChooseFile2Open")
+            ui.Check()
+        End Using
+
+        Dim dtList As DataTable = MakeMyTable("List1", 2, "FPDM,InvNo,KPRQ,VCODE,Buyer,CostCAT,Amt,Tax,Amount,VNAME,VTAXID,Mark,VAT,Created", "@@D@@@...@@##D", False, True, ",")
+        dtList.Rows.Add(1, "", "24442000000012345678", #5/27/2024#, "xml", "北京样例贸易有限公司", "租赁", 1000, 60, 1060, "深圳市样例科技有限公司", "914403001234567890", 0, 1, Today)
+        dtList.WriteXml(sArchive & "My" & Today.Year & ".tbl")
+        File.WriteAllText(sArchive & "2024/dz_24442000000012345678.xml", "<?xml version=""1.0""?><Archived/>")
+        Using ui As New UiScript
+            ui.Answer("DlgList", Sub(f)
+                                     Dim grid As DataGridView = CType(f, DlgList).DataGridView1
+                                     Assert.Equal(1, grid.Rows.Count)
+                                     Assert.Equal("24442000000012345678", grid.Rows(0).Cells("InvNo").Value)
+                                     CType(f, DlgList).OK_Button.PerformClick()
+                                 End Sub)
+            ui.Answer("FrmBrowser", Sub(f)
+                                        Assert.Equal(sArchive & "2024\dz_24442000000012345678.xml", f.Text)
+                                        f.Close()
+                                    End Sub)
+            CallPrivate(frm, "ShowListOrChooseFile2Open")
+            ui.Check()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FilePicker_ListsInvoiceFiles_AsksForAChoice_AndRemembersTheFolder()
+        Dim sRoot As String = NewPlace()
+        Dim sFolder As String = Path.Combine(sRoot, "inbox")
+        Directory.CreateDirectory(sFolder)
+        For Each sName As String In {"a.xml", "b.inv", "c.txt"}
+            File.WriteAllText(Path.Combine(sFolder, sName), "x")
+        Next
+        Dim sMsg As String = ""
+        Dim dlg As New DialogFiles With {.Q_Job = 10, .Q_Folder = sFolder}
+        Using ui As New UiScript
+            ui.Answer("DialogFiles", Sub(f)
+                                         Dim lv As ListView = CType(f, DialogFiles).ListView1
+                                         Dim lstNames = lv.Items.Cast(Of ListViewItem).Select(Function(it) it.Text.Trim).OrderBy(Function(s) s)
+                                         Assert.Equal({"a.xml", "b.inv"}, lstNames)
+                                         CType(f, DialogFiles).OK_Button.PerformClick()
+                                         Assert.True(f.Visible)
+                                         lv.Items.Cast(Of ListViewItem).First(Function(it) it.Text.Trim = "a.xml").Selected = True
+                                         CType(f, DialogFiles).OK_Button.PerformClick()
+                                     End Sub)
+            ui.Answer("MessageBoxForm", Sub(f)
+                                            sMsg = UiScript.MsgText(f)
+                                            UiScript.Reply(f, DialogResult.OK)
+                                        End Sub)
+            Assert.Equal(DialogResult.OK, dlg.ShowDialog())
+            ui.Check()
+        End Using
+        Assert.Equal("您需要选择一个文件", sMsg)
+        Assert.Equal(sFolder & "\a.xml", dlg.Q_FileName)
+        Assert.Contains(sFolder, File.ReadAllText(Path.Combine(sRoot, "profile", "FRQ.tbl")))
+
+        Dim sRecent As String = ""
+        Using ui As New UiScript, dlgNext As New DialogFiles With {.Q_Job = 10, .Q_Folder = sRoot}
+            ui.Answer("DialogFiles", Sub(f)
+                                         CType(f, DialogFiles).BtnFav.PerformClick()
+                                         sRecent = CType(f, DialogFiles).ContextMenuStrip1.Items(0).Text
+                                         CType(f, DialogFiles).ContextMenuStrip1.Close()
+                                         f.Close()
+                                     End Sub)
+            dlgNext.ShowDialog()
+            ui.Check()
+        End Using
+        Assert.Equal(sFolder, sRecent)
+    End Sub
+
+    <Fact>
+    Public Sub InstallFolder_TakesDriveC_RefusesALaterDrive()
+        NewPlace()
+        Dim sMsg As String = ""
+        For Each sChosen As String In {"C:\发票阅读器", "E:\发票阅读器"}
+            Dim frm As New Form1
+            Using ui As New UiScript
+                ui.Answer("DialogForm", Sub(f)
+                                            SetPriv(frm.FolderBrowserDialog1, "selectedPath", sChosen)
+                                            f.DialogResult = DialogResult.OK
+                                        End Sub)
+                If sChosen.StartsWith("E") Then
+                    ui.Answer("MessageBoxForm", Sub(f)
+                                                    sMsg = UiScript.MsgText(f)
+                                                    UiScript.Reply(f, DialogResult.OK)
+                                                End Sub)
+                End If
+                CallPrivate(frm, "ButtonFolder_Click", frm, EventArgs.Empty)
+                ui.Check()
+            End Using
+            If sChosen.StartsWith("C") Then Assert.Equal(sChosen, frm.TextBoxPath.Text) Else Assert.Equal("C:\XML365", frm.TextBoxPath.Text)
+        Next
+        Assert.Equal("需要安装到本地C盘", sMsg)
+    End Sub
+
+    <Fact>
+    Public Sub Uninstall_CancelKeepsTheWindow_OkClosesIt()
+        Dim frm As New Form1
+        Using ui As New UiScript
+            ui.Answer("MessageBoxForm", Sub(f) UiScript.Reply(f, DialogResult.Cancel))
+            ui.Answer("MessageBoxForm", Sub(f) UiScript.Reply(f, DialogResult.OK))
+            CallPrivate(frm, "Cancel_Button_Click", frm, EventArgs.Empty)
+            Assert.Equal(DialogResult.None, frm.DialogResult)
+            CallPrivate(frm, "Cancel_Button_Click", frm, EventArgs.Empty)
+            Assert.Equal(DialogResult.Cancel, frm.DialogResult)
+            ui.Check()
+        End Using
+    End Sub
+End Class
