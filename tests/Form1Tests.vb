@@ -32,7 +32,7 @@ Public Class Form1Tests
                                         Assert.Equal(sFile, f.Text)
                                         f.Close()
                                     End Sub)
-            CallPrivate(New Form1, "LoadReader", sFile)
+            OnNewForm1("LoadReader", sFile)
             ui.Check()
         End Using
     End Sub
@@ -42,14 +42,12 @@ Public Class Form1Tests
         Dim sArchive As String = Path.Combine(NewPlace(), "archive") & "/"
         Directory.CreateDirectory(sArchive & "2024")
         SaveQFSettings("Path4Received", sArchive, 2)
-        Dim frm As New Form1
-
         Using ui As New UiScript
             ui.Answer("DialogFiles", Sub(f)
                                          Assert.Equal(10S, Priv(f, "iJob"))
                                          f.Close()
                                      End Sub)
-            CallPrivate(frm, "ShowListOrChooseFile2Open")
+            OnNewForm1("ShowListOrChooseFile2Open")
             ui.Check()
         End Using
 
@@ -68,7 +66,7 @@ Public Class Form1Tests
                                         Assert.Equal(sArchive & "2024\dz_24442000000012345678.xml", f.Text)
                                         f.Close()
                                     End Sub)
-            CallPrivate(frm, "ShowListOrChooseFile2Open")
+            OnNewForm1("ShowListOrChooseFile2Open")
             ui.Check()
         End Using
     End Sub
@@ -82,8 +80,8 @@ Public Class Form1Tests
             File.WriteAllText(Path.Combine(sFolder, sName), "x")
         Next
         Dim sMsg As String = ""
-        Dim dlg As New DialogFiles With {.Q_Job = 10, .Q_Folder = sFolder}
-        Using ui As New UiScript
+        Dim sChosen As String = ""
+        Using ui As New UiScript, dlg As New DialogFiles With {.Q_Job = 10, .Q_Folder = sFolder}
             ui.Answer("DialogFiles", Sub(f)
                                          Dim lv As ListView = CType(f, DialogFiles).ListView1
                                          Dim lstNames = lv.Items.Cast(Of ListViewItem).Select(Function(it) it.Text.Trim).OrderBy(Function(s) s)
@@ -98,10 +96,11 @@ Public Class Form1Tests
                                             UiScript.Reply(f, DialogResult.OK)
                                         End Sub)
             Assert.Equal(DialogResult.OK, dlg.ShowDialog())
+            sChosen = dlg.Q_FileName
             ui.Check()
         End Using
         Assert.Equal("您需要选择一个文件", sMsg)
-        Assert.Equal(sFolder & "\a.xml", dlg.Q_FileName)
+        Assert.Equal(sFolder & "\a.xml", sChosen)
         Assert.Contains(sFolder, File.ReadAllText(Path.Combine(sRoot, "profile", "FRQ.tbl")))
 
         Dim sRecent As String = ""
@@ -123,8 +122,7 @@ Public Class Form1Tests
         NewPlace()
         Dim sMsg As String = ""
         For Each sChosen As String In {"C:\发票阅读器", "E:\发票阅读器"}
-            Dim frm As New Form1
-            Using ui As New UiScript
+            Using ui As New UiScript, frm As New Form1
                 ui.Answer("DialogForm", Sub(f)
                                             SetPriv(frm.FolderBrowserDialog1, "selectedPath", sChosen)
                                             f.DialogResult = DialogResult.OK
@@ -137,16 +135,15 @@ Public Class Form1Tests
                 End If
                 CallPrivate(frm, "ButtonFolder_Click", frm, EventArgs.Empty)
                 ui.Check()
+                If sChosen.StartsWith("C") Then Assert.Equal(sChosen, frm.TextBoxPath.Text) Else Assert.Equal("C:\XML365", frm.TextBoxPath.Text)
             End Using
-            If sChosen.StartsWith("C") Then Assert.Equal(sChosen, frm.TextBoxPath.Text) Else Assert.Equal("C:\XML365", frm.TextBoxPath.Text)
         Next
         Assert.Equal("需要安装到本地C盘", sMsg)
     End Sub
 
     <Fact>
     Public Sub Uninstall_CancelKeepsTheWindow_OkClosesIt()
-        Dim frm As New Form1
-        Using ui As New UiScript
+        Using ui As New UiScript, frm As New Form1
             ui.Answer("MessageBoxForm", Sub(f) UiScript.Reply(f, DialogResult.Cancel))
             ui.Answer("MessageBoxForm", Sub(f) UiScript.Reply(f, DialogResult.OK))
             CallPrivate(frm, "Cancel_Button_Click", frm, EventArgs.Empty)

@@ -7,9 +7,8 @@ Public Class InstallTests
 
     Private Shared Function Install(ByVal sFolder As String) As String
         Dim sMsg As String = ""
-        Dim frm As New Form1
-        frm.TextBoxPath.Text = sFolder
-        Using ui As New UiScript
+        Using ui As New UiScript, frm As New Form1
+            frm.TextBoxPath.Text = sFolder
             ui.Answer("MessageBoxForm", Sub(f)
                                             sMsg = UiScript.MsgText(f)
                                             UiScript.Reply(f, DialogResult.OK)
@@ -29,7 +28,7 @@ Public Class InstallTests
     Private Shared Function Dump(ByVal xKey As RegistryKey) As String
         Dim sOut As String = xKey.Name & vbLf
         For Each sName As String In xKey.GetValueNames
-            sOut &= sName & "=" & CStr(xKey.GetValue(sName, "").ToString) & vbLf
+            sOut &= sName & "=" & xKey.GetValue(sName, "").ToString & vbLf
         Next
         For Each sSub As String In xKey.GetSubKeyNames
             sOut &= Dump(xKey.OpenSubKey(sSub))
@@ -81,14 +80,14 @@ Public Class InstallTests
                                             sMsg = UiScript.MsgText(f)
                                             UiScript.Reply(f, DialogResult.OK)
                                         End Sub)
-            CallPrivate(New Form1, "LinkLabel1_LinkClicked", Nothing, Nothing)
+            OnNewForm1("LinkLabel1_LinkClicked", Nothing, Nothing)
             ui.Check()
         End Using
         Assert.StartsWith("Failed to download", sMsg)
 
         Dim sStandIn As String = Path.Combine(Path.GetDirectoryName(GetType(InstallTests).Assembly.Location), "..", "..", "..", "..", "stubs", "taxbrowser.sh")
         File.Copy(sStandIn, Path.Combine(sTax, "bravaLix税局专用浏览器.exe"), True)
-        CallPrivate(New Form1, "LinkLabel1_LinkClicked", Nothing, Nothing)
+        OnNewForm1("LinkLabel1_LinkClicked", Nothing, Nothing)
         Assert.True(LogShows("taxbrowser " & sTax))
     End Sub
 End Class

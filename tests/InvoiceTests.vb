@@ -72,7 +72,7 @@ Public Class InvoiceTests
                                      Assert.Contains("1166.00", frm.LabelTotal.Text)
                                      frm.ButtonClose.PerformClick()
                                  End Sub)
-            CallPrivate(New Form1, "LoadReader", sFile)
+            OnNewForm1("LoadReader", sFile)
             ui.Check()
         End Using
 
@@ -103,7 +103,7 @@ Public Class InvoiceTests
                                         f.Close()
                                     End Sub)
             ui.Answer("FrmMain", Sub(f) f.Close())
-            CallPrivate(New Form1, "LoadReader", WriteInvoice("xml"))
+            OnNewForm1("LoadReader", WriteInvoice("xml"))
             ui.Check()
         End Using
         Assert.Equal("<?xml version=""1.0"" encoding=""UTF-8""?>" & sSignature, sShown)
@@ -115,7 +115,7 @@ Public Class InvoiceTests
                                      blnSign = CType(f, FrmMain).ButtonSign.Enabled
                                      f.Close()
                                  End Sub)
-            CallPrivate(New Form1, "LoadReader", WriteInvoice("inv", InvoiceXml("")))
+            OnNewForm1("LoadReader", WriteInvoice("inv", InvoiceXml("")))
             ui.Check()
         End Using
         Assert.False(blnSign)
@@ -129,7 +129,7 @@ Public Class InvoiceTests
                                      CType(f, FrmMain).ButtonCheck.PerformClick()
                                      f.Close()
                                  End Sub)
-            CallPrivate(New Form1, "LoadReader", WriteInvoice("inv"))
+            OnNewForm1("LoadReader", WriteInvoice("inv"))
             ui.Check()
         End Using
         Assert.True(LogShows("browser https://inv-veri.chinatax.gov.cn/index.html"))
@@ -145,7 +145,7 @@ Public Class InvoiceTests
                                             sMsg = UiScript.MsgText(f)
                                             UiScript.Reply(f, DialogResult.OK)
                                         End Sub)
-            CallPrivate(New Form1, "LoadReader", WriteInvoice(sKind, sXml))
+            OnNewForm1("LoadReader", WriteInvoice(sKind, sXml))
             ui.Check()
         End Using
         Assert.StartsWith("未能读取发票数据", sMsg)

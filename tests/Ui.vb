@@ -13,6 +13,7 @@ Friend Class UiScript
     Private ReadOnly tmrTick As New Timer With {.Interval = 100}
     Private ReadOnly qSteps As New Queue(Of KeyValuePair(Of String, Action(Of Form)))
     Private iWaited As Integer = 0
+    Private frmLastTop As Form
     Private ReadOnly lstErrors As New List(Of String)
 
     Public Sub New()
@@ -27,7 +28,10 @@ Friend Class UiScript
 
     Private Sub OnTick(sender As Object, e As EventArgs)
         Dim frmTop As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible)
-        If qSteps.Count > 0 AndAlso frmTop IsNot Nothing AndAlso frmTop.GetType.Name = qSteps.Peek.Key Then
+        ' A window is answered once it has stayed on top for a tick, so that it is fully shown.
+        Dim blnSettled As Boolean = frmTop IsNot Nothing AndAlso frmTop Is frmLastTop
+        frmLastTop = frmTop
+        If blnSettled AndAlso qSteps.Count > 0 AndAlso frmTop.GetType.Name = qSteps.Peek.Key Then
             iWaited = 0
             Dim actStep As Action(Of Form) = qSteps.Dequeue.Value
             ' Posted, not run here: the timer ticks again while a window that the step opens is up.
@@ -89,6 +93,13 @@ Friend Module Reach
     ''' <summary>Calls a private method or handler as the program does.</summary>
     Public Function CallPrivate(ByVal obj As Object, ByVal sName As String, ParamArray args() As Object) As Object
         Return obj.GetType.GetMethod(sName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(obj, args)
+    End Function
+
+    ''' <summary>Calls a private method of a new Form1, which is disposed after.</summary>
+    Public Function OnNewForm1(ByVal sName As String, ParamArray args() As Object) As Object
+        Using frm As New Form1
+            Return CallPrivate(frm, sName, args)
+        End Using
     End Function
 
     ''' <summary>
