@@ -9,10 +9,7 @@ Public Class Form1Tests
         NewPlace()
         Dim sMsg As String = ""
         Using ui As New UiScript
-            ui.Answer("MessageBoxForm", Sub(f)
-                                            sMsg = UiScript.MsgText(f)
-                                            UiScript.Reply(f, DialogResult.OK)
-                                        End Sub)
+            ui.AnswerMessage(DialogResult.OK, Sub(s) sMsg = s)
             Dim frm As New Form1
             Application.Run(frm)
             ui.Check()
@@ -91,10 +88,7 @@ Public Class Form1Tests
                                          lv.Items.Cast(Of ListViewItem).First(Function(it) it.Text.Trim = "a.xml").Selected = True
                                          CType(f, DialogFiles).OK_Button.PerformClick()
                                      End Sub)
-            ui.Answer("MessageBoxForm", Sub(f)
-                                            sMsg = UiScript.MsgText(f)
-                                            UiScript.Reply(f, DialogResult.OK)
-                                        End Sub)
+            ui.AnswerMessage(DialogResult.OK, Sub(s) sMsg = s)
             Assert.Equal(DialogResult.OK, dlg.ShowDialog())
             sChosen = dlg.Q_FileName
             ui.Check()
@@ -128,10 +122,7 @@ Public Class Form1Tests
                                             f.DialogResult = DialogResult.OK
                                         End Sub)
                 If sChosen.StartsWith("E") Then
-                    ui.Answer("MessageBoxForm", Sub(f)
-                                                    sMsg = UiScript.MsgText(f)
-                                                    UiScript.Reply(f, DialogResult.OK)
-                                                End Sub)
+                    ui.AnswerMessage(DialogResult.OK, Sub(s) sMsg = s)
                 End If
                 CallPrivate(frm, "ButtonFolder_Click", frm, EventArgs.Empty)
                 ui.Check()
@@ -144,8 +135,8 @@ Public Class Form1Tests
     <Fact>
     Public Sub Uninstall_CancelKeepsTheWindow_OkClosesIt()
         Using ui As New UiScript, frm As New Form1
-            ui.Answer("MessageBoxForm", Sub(f) UiScript.Reply(f, DialogResult.Cancel))
-            ui.Answer("MessageBoxForm", Sub(f) UiScript.Reply(f, DialogResult.OK))
+            ui.AnswerMessage(DialogResult.Cancel)
+            ui.AnswerMessage(DialogResult.OK)
             CallPrivate(frm, "Cancel_Button_Click", frm, EventArgs.Empty)
             Assert.Equal(DialogResult.None, frm.DialogResult)
             CallPrivate(frm, "Cancel_Button_Click", frm, EventArgs.Empty)

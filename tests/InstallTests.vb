@@ -9,10 +9,7 @@ Public Class InstallTests
         Dim sMsg As String = ""
         Using ui As New UiScript, frm As New Form1
             frm.TextBoxPath.Text = sFolder
-            ui.Answer("MessageBoxForm", Sub(f)
-                                            sMsg = UiScript.MsgText(f)
-                                            UiScript.Reply(f, DialogResult.OK)
-                                        End Sub)
+            ui.AnswerMessage(DialogResult.OK, Sub(s) sMsg = s)
             CallPrivate(frm, "OK_Button_Click", frm, EventArgs.Empty)
             ui.Check()
         End Using
@@ -76,10 +73,7 @@ Public Class InstallTests
         SaveQFSettings("TaxBrowser", sTax, 2)
         Dim sMsg As String = ""
         Using ui As New UiScript
-            ui.Answer("MessageBoxForm", Sub(f)
-                                            sMsg = UiScript.MsgText(f)
-                                            UiScript.Reply(f, DialogResult.OK)
-                                        End Sub)
+            ui.AnswerMessage(DialogResult.OK, Sub(s) sMsg = s)
             OnNewForm1("LinkLabel1_LinkClicked", Nothing, Nothing)
             ui.Check()
         End Using

@@ -141,10 +141,7 @@ Public Class InvoiceTests
     Public Sub NoInvoiceData_SaysSo_AndCloses(ByVal sKind As String, ByVal sXml As String)
         Dim sMsg As String = ""
         Using ui As New UiScript
-            ui.Answer("MessageBoxForm", Sub(f)
-                                            sMsg = UiScript.MsgText(f)
-                                            UiScript.Reply(f, DialogResult.OK)
-                                        End Sub)
+            ui.AnswerMessage(DialogResult.OK, Sub(s) sMsg = s)
             OnNewForm1("LoadReader", WriteInvoice(sKind, sXml))
             ui.Check()
         End Using

@@ -26,6 +26,14 @@ Friend Class UiScript
         Return Me
     End Function
 
+    ''' <summary>Answers a message box with the button given, handing its text to actText.</summary>
+    Public Function AnswerMessage(ByVal dlgResult As DialogResult, Optional ByVal actText As Action(Of String) = Nothing) As UiScript
+        Return Answer("MessageBoxForm", Sub(f)
+                                            If actText IsNot Nothing Then actText(MsgText(f))
+                                            f.DialogResult = dlgResult
+                                        End Sub)
+    End Function
+
     Private Sub OnTick(sender As Object, e As EventArgs)
         Dim frmTop As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible)
         ' A window is answered once it has stayed on top for a tick, so that it is fully shown.
@@ -67,22 +75,15 @@ Friend Class UiScript
         tmrTick.Dispose()
     End Sub
 
-    Public Shared Function MsgText(ByVal frm As Form) As String
+    Private Shared Function MsgText(ByVal frm As Form) As String
         If frm.GetType.Name <> "MessageBoxForm" Then Return ""
         Return CStr(Priv(frm, "msgbox_text"))
     End Function
-
-    ''' <summary>Answers a message box with the button given.</summary>
-    Public Shared Sub Reply(ByVal frm As Form, ByVal dlgResult As DialogResult)
-        Assert.Equal("MessageBoxForm", frm.GetType.Name)
-        frm.DialogResult = dlgResult
-    End Sub
 End Class
 
 Friend Module Reach
     Public Function Priv(ByVal obj As Object, ByVal sName As String) As Object
         Dim fld As FieldInfo = obj.GetType.GetField(sName, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance)
-        If fld Is Nothing Then fld = obj.GetType.BaseType.GetField(sName, BindingFlags.NonPublic Or BindingFlags.Instance)
         Return fld.GetValue(obj)
     End Function
 
