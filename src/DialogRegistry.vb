@@ -213,8 +213,8 @@ Public Class DialogRegistry
         End If
 
 
-        ' This makes a zero-length array. Each OpenWithProgids entry is written as an empty
-        ' REG_NONE value (kindProgID), because Windows reads only the value name as a ProgID.
+        ' This makes a zero-length array. Each OpenWithProgids entry is written as an empty value of
+        ' kind kindProgID (REG_NONE on Windows), because Windows reads only the value name as a ProgID.
         ReDim byteArray(-1)
         xKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts", True)
         If xKey.OpenSubKey(sExt) Is Nothing Then

@@ -86,7 +86,6 @@ Public Class FrmMain
         Catch ex As Exception
             Return 0
         End Try
-        If xInv.Name.LocalName <> "EInvoice" Then Return 0
 
         Dim xVAT As XElement = xInv.Descendants("GeneralOrSpecialVAT").FirstOrDefault
         Dim sSellerID As String = GetText(xInv, "SellerIdNum")
