@@ -188,6 +188,7 @@ Public Class FrmMain
     End Sub
 
     Private Sub ButtonCheck_Click(sender As Object, e As EventArgs) Handles ButtonCheck.Click
+        If String.IsNullOrEmpty(sName4IE) Then sName4IE = GetQFSettings("IETYPE", 1)  '上次找到查验网站的浏览器
         Locate2Edge()
     End Sub
 
