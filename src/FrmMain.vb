@@ -60,7 +60,9 @@ Public Class FrmMain
         Dim txtInvoice As String = ""
         Dim byteHead() As Byte = My.Computer.FileSystem.ReadAllBytes(sFileName)
         If byteHead.Length < 2 OrElse byteHead(0) <> 80 OrElse byteHead(1) <> 75 Then     '不是PK开头的压缩包
-            Return My.Computer.FileSystem.ReadAllText(sFileName)
+            Using sr As New StreamReader(New MemoryStream(byteHead))
+                Return sr.ReadToEnd
+            End Using
         End If
         Using zipOFD As ZipArchive = ZipFile.OpenRead(sFileName)
             For Each entryX As ZipArchiveEntry In zipOFD.Entries
