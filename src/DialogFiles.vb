@@ -165,9 +165,9 @@ Public Class DialogFiles
         Dim sSize As String, dLenght As Double, dt1 As DateTime, iDiff As Integer
         With My.Computer.FileSystem
             For i = 0 To iCount - 1
-                ' The test is on the full path, so a "~" anywhere in the folder skips every file.
-                ' Skipped files are taken off the count below.
-                If saFiles(i).Contains("~") Then
+                ' The test is on the file name, so a "~" in the folder skips no file. Skipped files
+                ' are taken off the count below.
+                If saFiles(i).Substring(iLen).Contains("~") Then
                     iTmp += 1
                 Else
 
@@ -209,9 +209,9 @@ Public Class DialogFiles
         dvShow = dtShow.DefaultView
         dvShow.Sort = "PTYPE,Modified DESC"
         If String.IsNullOrEmpty(sFolder) = False Then
-            ' The trailing backslash is removed so later joins add exactly one, which turns "C:\"
-            ' into "C:".
-            If sFolder.EndsWith("\") = True Then
+            ' The trailing backslash is removed so later joins add exactly one. A drive root such
+            ' as "C:\" keeps it.
+            If sFolder.EndsWith("\") = True AndAlso sFolder.Length > 3 Then
                 Dim iLen As Integer = sFolder.Length
                 sFolder = sFolder.Substring(0, iLen - 1)
             End If
@@ -333,7 +333,8 @@ Public Class DialogFiles
             If sPath = sFolder & "\" Then Return 0
         End If
         If My.Computer.FileSystem.DirectoryExists(sPath) Then
-            If sPath.EndsWith("\") = True Then
+            Dim sOld As String = sFolder
+            If sPath.EndsWith("\") = True AndAlso sPath.Length > 3 Then
                 Dim iLen As Integer = sPath.Length
                 sFolder = sPath.Substring(0, iLen - 1)
             Else
@@ -345,6 +346,8 @@ Public Class DialogFiles
             If PaintTV2(1) > 0 Then
                 Me.tPath.Text = sFolder
                 ShowFiles()
+            Else
+                sFolder = sOld
             End If
             Return 1
         ElseIf My.Computer.FileSystem.FileExists(sPath) = True Then
@@ -409,6 +412,7 @@ Public Class DialogFiles
 
     Private Sub TreeView2_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeView2.AfterSelect
         Dim sSub As String = Me.TreeView2.SelectedNode.Text
+        Dim sOld As String = sFolder
         ' A child of the listed folder is appended. Otherwise the selected node is a sibling and
         ' replaces the last path segment.
         If nSub > 0 Then
@@ -425,10 +429,13 @@ Public Class DialogFiles
             sFolder = sCheck
         End If
 
-        ' Passing 0 keeps the sibling list on screen when the new folder has no subfolders.
+        ' Passing 0 keeps the sibling list on screen when the new folder has no subfolders. A
+        ' folder that cannot be listed is not entered.
         If PaintTV2(0) > 0 Then
             Me.tPath.Text = sFolder
             ShowFiles()
+        Else
+            sFolder = sOld
         End If
     End Sub
 
@@ -499,13 +506,17 @@ Public Class DialogFiles
     End Sub
 
     Private Sub ShowUpperLevel()
-        ' When nSub is 0 the tree already shows the parent's children. It climbs twice so the view
-        ' actually moves up one level.
-        If nSub = 0 Then sFolder = GetParentFolder()
+        Dim sOld As String = sFolder
+        ' When nSub is 0 and the tree still shows the siblings, it already shows the parent's
+        ' children. It climbs twice so the view actually moves up one level. An empty tree shows
+        ' no siblings, so it climbs once.
+        If nSub = 0 AndAlso TreeView2.Nodes.Count > 0 Then sFolder = GetParentFolder()
         sFolder = GetParentFolder()
         If PaintTV2(1) > 0 Then
             Me.tPath.Text = sFolder
             ShowFiles()
+        Else
+            sFolder = sOld
         End If
     End Sub
 
@@ -517,7 +528,7 @@ Public Class DialogFiles
     Private Function PaintTV2(ByVal iClear As Short) As Short
         Dim vFolder As ObjectModel.ReadOnlyCollection(Of String)
         Dim saFolder() As String
-        Dim i, iTmp As Integer, bR As Short = 0
+        Dim i, iTmp As Integer, bR As Short = 0, nOld As Integer = nSub
         nSub = 0
         Try
             vFolder = My.Computer.FileSystem.GetDirectories(sFolder)
@@ -530,7 +541,7 @@ Public Class DialogFiles
             bR = 1
         Catch ex As Exception
         End Try
-        If bR = 0 Then Return 0
+        If bR = 0 Then nSub = nOld : Return 0
         If nSub = 0 Then
             If iClear > 0 Then TreeView2.Nodes.Clear()
             Return 1
@@ -590,11 +601,14 @@ Public Class DialogFiles
         Dim sName As String = e.ClickedItem.Text
         ' The "No history" placeholder is recognised by its "No" prefix and does nothing.
         If Not sName.StartsWith("No") Then
+            Dim sOld As String = sFolder
             sFolder = sName.Trim
             If PaintTV2(1) > 0 Then
                 Me.tPath.Text = sFolder
                 ShowFiles()
                 Me.nSub = 1
+            Else
+                sFolder = sOld
             End If
         End If
     End Sub
@@ -722,8 +736,9 @@ Public Class DialogFiles
 
         End If
         Dim iLen As Integer, iMax As Integer, shFlag As Short, i As Integer
-        ' A trailing backslash is removed so "C:\Inv\" and "C:\Inv" match the same entry.
-        If sFolder.EndsWith("\") Then
+        ' A trailing backslash is removed so "C:\Inv\" and "C:\Inv" match the same entry. A drive
+        ' root such as "C:\" keeps it.
+        If sFolder.EndsWith("\") AndAlso sFolder.Length > 3 Then
             iLen = sFolder.Length
             sFolder = sFolder.Substring(0, iLen - 1)
         End If

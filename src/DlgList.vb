@@ -133,7 +133,8 @@ Public Class DlgList
     End Sub
 
     Private Sub DataGridView1_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView1.CellDoubleClick
-        ' A header double-click also opens the previously current row.
+        ' A header double-click (row index -1), such as one to resize a column, opens nothing.
+        If e.RowIndex < 0 Then Exit Sub
         OK_Button.PerformClick()
     End Sub
 End Class

@@ -416,7 +416,7 @@ Public Class FrmBrowser
             Dim iBL As Integer
             If iCount < 3 Then : iBL = 80 : Else : iBL = 30 : End If
             sB.Append("<tr height=" & Chr(34) & iBL.ToString & Chr(34))
-            sB.Append("> <td colspan=" & Chr(34) & "8" & Chr(34))
+            sB.Append("> <td colspan=" & Chr(34) & IIf(iSpecialBiz = 20, "6", "8") & Chr(34))
             sB.Append("> </td></tr> ")
             sB.AppendLine()
         End If
@@ -474,7 +474,7 @@ Public Class FrmBrowser
             sB.Append(">¥ " & Format(CDbl(sTotal), "#,##0.00") & "</td></tr></table>")
         End If
         sB.AppendLine()
-        Dim iH0 As Integer = 10
+        Dim iH0 As Integer = 100
         If sNote.Length < 100 Then : iH0 = 60 : End If
         sB.Append("<div style=" & Chr(34) & "width: 1000px; height: " & iH0.ToString & "px;" & Chr(34))
         sB.Append(">")

@@ -644,21 +644,23 @@ Public Class FrmGrid
             Else
                 If Not sKey.Contains(sPrev) Then iRowC = 0
             End If
+            sPrev = sKey
 
         End If
         If blnBlank Then
             sPrev = "" : Exit Sub
         End If
 
-        With dtList
-            iRow = .Rows.Count - 1
+        With dtList.DefaultView
+            iRow = .Count - 1
 
             ' Scans column by column, so a match in an earlier text column wins over an earlier
-            ' row in a later column. The grid cursor moves to the same row index in column iColB.
+            ' row in a later column. The view holds the rows as the grid shows them, sorted and
+            ' filtered, so the grid cursor moves to the same row index in column iColB.
             For i = iColB To UBound(iDataType)
                 If iDataType(i) = 0 Then
                     For r As Integer = iRowC To iRow
-                        If .Rows(r).Item(i).ToString.ToLower.Contains(sKey) Then
+                        If .Item(r).Item(i).ToString.ToLower.Contains(sKey) Then
                             blnFound = True
                             iRowC = r
                             Exit For
@@ -728,7 +730,8 @@ Public Class FrmGrid
         If blnGetSel Then
             If Not blnCheckBoxes Then OK_Button.PerformClick() : Exit Sub
         Else
-            If blnCheckBoxes Then
+            ' A header (row index -1) has no tick to flip.
+            If blnCheckBoxes AndAlso e.RowIndex >= 0 Then
                 Dim blnSelect As Boolean = False
                 Dim dRow As DataGridViewRow = DataGridView1.Rows(e.RowIndex)
                 blnSelect = dRow.Cells(iColCheckBox).Value
@@ -810,10 +813,11 @@ Public Class FrmGrid
                 End If
             End With
         End If
-        ' Fewer than two items shows the whole-table total, or nothing when deletion is allowed.
-        ' For example, cells 10, 20.5 and -5 show "Count: 3   Sum: 25.50".
+        ' Fewer than two items shows the whole-table total, or nothing when deletion is allowed or
+        ' any cells are summed, which has no table total. For example, cells 10, 20.5 and -5 show
+        ' "Count: 3   Sum: 25.50".
         If iCount < 2 Then
-            If blnDel Then
+            If blnDel OrElse blnSumAny Then
                 LabelAmt.Text = ""
             Else
                 LabelAmt.Text = "Count: " & dtList.Rows.Count.ToString & "   Sum: " & FormatNumber(dblAmtSum, 2)
@@ -916,19 +920,20 @@ Public Class FrmGrid
         objStyle = New DataGridViewCellStyle With {.BackColor = Color.Orange,
                                                    .ForeColor = Color.Black}
 
-        With dtList
-            iTotalCol = .Columns.Count - 1
+        ' Rows are read from the view, in the order and filter that the grid shows them.
+        With dtList.DefaultView
+            iTotalCol = .Table.Columns.Count - 1
             j = 0
             ' With no TargetRow every row is checked. Otherwise only that row is checked, and only
             ' then are passing cells reset to the regular style.
             If TargetRow < 0 Then
-                iR = .Rows.Count - 1
+                iR = .Count - 1
             Else
                 j = TargetRow
                 iR = TargetRow
             End If
             For iCol = 0 To iTotalCol
-                SearchStr = .Columns(iCol).ColumnName
+                SearchStr = .Table.Columns(iCol).ColumnName
                 ' Allowed values come from the dtLimit rows whose Type equals this column name,
                 ' with the value in their second column. Columns with no such rows are not
                 ' checked. The filter stays set on dtLimit.DefaultView after the function returns.
@@ -942,7 +947,7 @@ Public Class FrmGrid
                     cc3 = ""
                     blnErr = False
                     For iTotalRows = j To iR
-                        s = .Rows(iTotalRows).Item(iCol).ToString
+                        s = .Item(iTotalRows).Item(iCol).ToString
                         If String.IsNullOrEmpty(s) Then
                             blnErr = True
                         Else
@@ -959,8 +964,7 @@ Public Class FrmGrid
                         End If
 
                         If blnErr Then
-                            ' The grid row is addressed by table row index, so this relies on the
-                            ' grid showing rows in table order.
+                            ' The view row index is the grid row index.
                             If TargetRow > -1 Then DataGridView1.Rows(iTotalRows).Cells(iCol).Style = instanceRegularStyle
                         Else
                             DataGridView1.Rows(iTotalRows).Cells(iCol).Style = objStyle

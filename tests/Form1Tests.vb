@@ -97,18 +97,67 @@ Public Class Form1Tests
         Assert.Equal(sFolder & "\a.xml", sChosen)
         Assert.Contains(sFolder, File.ReadAllText(Path.Combine(sRoot, "profile", "FRQ.tbl")))
 
+        ' The remembered folder, once deleted, is not taken: the dialog stays in its own folder.
         Dim sRecent As String = ""
+        File.WriteAllText(Path.Combine(sRoot, "d.xml"), "x")
         Using ui As New UiScript, dlgNext As New DialogFiles With {.Q_Job = 10, .Q_Folder = sRoot}
             ui.Answer("DialogFiles", Sub(f)
-                                         CType(f, DialogFiles).BtnFav.PerformClick()
-                                         sRecent = CType(f, DialogFiles).ContextMenuStrip1.Items(0).Text
-                                         CType(f, DialogFiles).ContextMenuStrip1.Close()
-                                         f.Close()
+                                         Dim dlg As DialogFiles = f
+                                         dlg.BtnFav.PerformClick()
+                                         Dim itRecent As ToolStripItem = dlg.ContextMenuStrip1.Items(0)
+                                         sRecent = itRecent.Text
+                                         dlg.ContextMenuStrip1.Close()
+                                         Directory.Delete(sFolder, True)
+                                         CallPrivate(dlg, "ContextMenuStrip1_ItemClicked", dlg.ContextMenuStrip1, New ToolStripItemClickedEventArgs(itRecent))
+                                         Assert.Equal(sRoot, dlg.tPath.Text)
+                                         dlg.ListView1.Items(0).Selected = True
+                                         dlg.OK_Button.PerformClick()
                                      End Sub)
             dlgNext.ShowDialog()
+            sChosen = dlgNext.Q_FileName
             ui.Check()
         End Using
         Assert.Equal(sFolder, sRecent)
+        Assert.Equal(sRoot & "\d.xml", sChosen)
+    End Sub
+
+    <Fact>
+    Public Sub FilePicker_UpGoesToTheParent_AndADriveRootStaysWhole()
+        Dim sRoot As String = NewPlace()
+        Directory.CreateDirectory(Path.Combine(sRoot, "a", "b"))
+        For Each sStart As String In {sRoot & "\a\b", "C:\"}
+            Using ui As New UiScript, dlg As New DialogFiles With {.Q_Job = 10, .Q_Folder = sStart}
+                ui.Answer("DialogFiles", Sub(f)
+                                             Dim frm As DialogFiles = f
+                                             If sStart = "C:\" Then Assert.Equal("C:\", frm.tPath.Text)
+                                             frm.BtnUp.PerformClick()
+                                             If sStart <> "C:\" Then Assert.Equal(sRoot & "\a", frm.tPath.Text)
+                                             f.Close()
+                                         End Sub)
+                dlg.ShowDialog()
+                ui.Check()
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub FilePicker_ASubfolderThatCannotBeListed_KeepsTheFolder()
+        Dim sFolder As String = Path.Combine(NewPlace(), "inbox")
+        Directory.CreateDirectory(Path.Combine(sFolder, "gone"))
+        File.WriteAllText(Path.Combine(sFolder, "a.xml"), "x")
+        Using ui As New UiScript, dlg As New DialogFiles With {.Q_Job = 8, .Q_Folder = sFolder}
+            ui.Answer("DialogFiles", Sub(f)
+                                         Dim frm As DialogFiles = f
+                                         Directory.Delete(Path.Combine(sFolder, "gone"))
+                                         frm.TreeView2.SelectedNode = frm.TreeView2.Nodes(0)
+                                         Assert.Equal(sFolder, frm.tPath.Text)
+                                         frm.ListView1.Items(0).Selected = True
+                                         frm.OK_Button.PerformClick()
+                                     End Sub)
+            Assert.Equal(DialogResult.OK, dlg.ShowDialog())
+            Assert.Equal(sFolder & "\a.xml", dlg.Q_FileName)
+            ui.Check()
+        End Using
     End Sub
 
     <Fact>
