@@ -37,8 +37,8 @@ Public Class DialogRegistry
     End Property
     ''' <summary>
     ''' Set this to the application folder, without a trailing backslash, before the form loads. For
-    ''' example, "C:\App" gives the command "C:\App\InvoiceReader.exe %1". An empty value gives
-    ''' "\InvoiceReader.exe %1".
+    ''' example, "C:\App" gives the command ""C:\App\InvoiceReader.exe" "%1"", both paths quoted so
+    ''' that a space keeps each one argument. An empty value gives ""\InvoiceReader.exe" "%1"".
     ''' </summary>
     Public WriteOnly Property Q_Path4App As String
         Set(value As String)
@@ -128,10 +128,12 @@ Public Class DialogRegistry
             Dim tempKey As RegistryKey = xKey.CreateSubKey(sExeName)
             tempKey.SetValue("", sDocGUID + "\" + sExeName)
             tempKey.SetValue("Path", sDocGUID + "\")
+            tempKey.Close()
         Else
             With xKey.OpenSubKey(sExeName, True)
                 .SetValue("", sDocGUID + "\" + sExeName)
                 .SetValue("Path", sDocGUID + "\")
+                .Close()
             End With
         End If
         xKey.Close()
@@ -143,7 +145,7 @@ Public Class DialogRegistry
         If xKey.OpenSubKey(sProgID) Is Nothing Then
             Dim tempKey As RegistryKey = xKey.CreateSubKey(sProgID)
             tempKey.SetValue("", sDESC)
-            tempKey.CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", sDocGUID + "\" + sExeName + " %1")
+            tempKey.CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", """" + sDocGUID + "\" + sExeName + """ ""%1""")
             iDone = 1
         Else
             With xKey.OpenSubKey(sProgID, True)
@@ -159,26 +161,28 @@ Public Class DialogRegistry
                     End If
                 End If
                 If .OpenSubKey("Shell") Is Nothing Then
-                    .CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", sDocGUID + "\" + sExeName + " %1")
+                    .CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", """" + sDocGUID + "\" + sExeName + """ ""%1""")
                     iDone = 1
                 Else
                     iDone = 2
                 End If
+                .Close()
             End With
             If iDone = 2 Then
                 Try
-                    With xKey.OpenSubKey(sProgID, True).OpenSubKey("Shell", True).OpenSubKey("Open", True).OpenSubKey("Command", True)
+                    With xKey.OpenSubKey(sProgID, True).CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command")
                         If .GetValue("") Is Nothing Then
-                            .SetValue("", sDocGUID + "\" + sExeName + " %1")
+                            .SetValue("", """" + sDocGUID + "\" + sExeName + """ ""%1""")
                         Else
-                            ' If the command already contains this exe's full path, it is left as
-                            ' it is and iDone is set to 0.
-                            If .GetValue("").ToString.Contains(sDocGUID + "\" + sExeName) Then
+                            ' If the command already contains this exe's full path, quoted, it is
+                            ' left as it is and iDone is set to 0.
+                            If .GetValue("").ToString.Contains("""" + sDocGUID + "\" + sExeName + """") Then
                                 iDone = 0
                             Else
-                                .SetValue("", sDocGUID + "\" + sExeName + " %1")
+                                .SetValue("", """" + sDocGUID + "\" + sExeName + """ ""%1""")
                             End If
                         End If
+                        .Close()
                     End With
                 Catch ex As Exception
                 End Try
@@ -234,6 +238,7 @@ Public Class DialogRegistry
                     .OpenSubKey("OpenWithProgids", True).SetValue(sProgID, byteArray, kindProgID)
                     iDone = 1
                 End If
+                .Close()
             End With
         End If
         xKey.Close()
@@ -361,7 +366,7 @@ Part6:
             If xKey Is Nothing Then
                 xKey = Registry.ClassesRoot.CreateSubKey(sProgID)
                 xKey.SetValue("", sDESC)
-                xKey.CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", sPath4App + "\InvoiceReader.exe %1")
+                xKey.CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", """" + sPath4App + "\InvoiceReader.exe"" ""%1""")
                 xKey.Close()
             Else
                 xKey.Close()
@@ -515,21 +520,21 @@ Part6:
             End If
 
             Try
-                xKey.CreateSubKey("shell").CreateSubKey("open").CreateSubKey("command").SetValue("", sPath4App + "\InvoiceReader.exe %1")
+                xKey.CreateSubKey("shell").CreateSubKey("open").CreateSubKey("command").SetValue("", """" + sPath4App + "\InvoiceReader.exe"" ""%1""")
                 iStep = 10
                 xKey.Close()
             Catch ex As Exception
             End Try
 
         Else
-            If CStr(xKey.OpenSubKey("shell\open\command").GetValue("", "")).Contains("") Then
+            If CStr(xKey.OpenSubKey("shell\open\command").GetValue("", "")).Contains("""" + sPath4App + "\InvoiceReader.exe""") Then
                 iStep = 10
             End If
 
             If iStep < 10 Then
                 Try
                     xKey = Registry.ClassesRoot.OpenSubKey(sMainKey & "\shell\open\command", True)
-                    xKey.OpenSubKey("shell\open\command", True).SetValue("", sPath4App + "\InvoiceReader.exe %1")
+                    xKey.SetValue("", """" + sPath4App + "\InvoiceReader.exe"" ""%1""")
                     iStep = 10
                     xKey.Close()
                 Catch ex As Exception

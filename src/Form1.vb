@@ -44,13 +44,13 @@ Public Class Form1
         Dim iPos As Int32 = txtAll.IndexOf(".exe ")
 
         If iPos > 0 Then
-            sFileName = txtAll.Substring(iPos + 5).Trim
+            sFileName = txtAll.Substring(iPos + 5).Trim.Trim(Chr(34))
         Else
             sFileName = ""
             If Not txtAll.EndsWith(".exe") Then
                 iPos = txtAll.IndexOf(".exe")
                 If iPos > 0 Then
-                    txtAll = txtAll.Substring(iPos + 5).Trim
+                    txtAll = txtAll.Substring(iPos + 5).Trim.Trim(Chr(34))
                     If txtAll.Contains(Chr(10)) Then txtAll = txtAll.Replace(Chr(10), "")
                     If txtAll.Contains(Chr(13)) Then txtAll = txtAll.Replace(Chr(13), "")
                     If txtAll.Length > 6 Then sFileName = txtAll
@@ -179,7 +179,7 @@ SkipDownload:
     Private Sub KillExistingProcess(ByVal sKeyWord As String)
         Dim runningProcesses() As Process = Process.GetProcessesByName(sKeyWord)
         Dim iCounts As Integer = runningProcesses.Length
-        If iCounts >= 2 Then
+        If iCounts >= 1 Then
             Dim iPID As Integer = Process.GetCurrentProcess().Id
             For ix As Integer = 0 To iCounts - 1
                 If runningProcesses(ix).Id <> iPID Then
@@ -361,7 +361,7 @@ SkipDownload:
                 .ShowDialog()
                 iUpdated = .DialogResult
                 .Dispose()
-                If iUpdated > 0 Then
+                If iUpdated = DialogResult.OK Then
                     CreateMyShortcut(FFN)
                     MsgBox("恭喜，已顺利安装XML格式数电票阅读器，双击数电票文件即可轻松查看!", MsgBoxStyle.Information, "XML/OFD 数电票阅读器")
                 End If
@@ -431,7 +431,7 @@ SkipDownload:
             Call Unlock4File(txtApp)
         End If
 
-        Call Shell(txtApp, AppWinStyle.NormalFocus, False)
+        Call Shell(Chr(34) & txtApp & Chr(34), AppWinStyle.NormalFocus, False)
     End Sub
 
     Private Sub CreateMyShortcut(ByVal sTargetApp As String)

@@ -5,13 +5,13 @@ Module ModADS
 
     '~~~> Get File Attributes
     '此API返回指定文件的属性，失败时返回-1
-    <DllImport("kernel32", EntryPoint:="GetFileAttributes")>
+    <DllImport("kernel32", EntryPoint:="GetFileAttributes", CharSet:=CharSet.Unicode)>
     Private Function GetFileAttributes(ByVal fileName As String) As Integer
     End Function
 
     '~~~> Delete the specified file
     '此方法用于删除计算机上的一个文件，需要传递文件的名称
-    <DllImport("kernel32", EntryPoint:="DeleteFile")>
+    <DllImport("kernel32", EntryPoint:="DeleteFile", CharSet:=CharSet.Unicode)>
     Private Function DeleteFile(ByVal fileName As String) As Boolean
     End Function
 

@@ -330,7 +330,11 @@ Module ModThis
         '前一版本部分目录
         Dim sPath1 As String = "C:\XML365"
         With My.Computer.FileSystem
-            If Not .DirectoryExists(sPath1) Then .CreateDirectory(sPath1)
+            Try
+                If Not .DirectoryExists(sPath1) Then .CreateDirectory(sPath1)
+            Catch ex As Exception
+                Return 0
+            End Try
         End With
 
         sPath2 = sPath1 & "\Received"

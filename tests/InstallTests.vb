@@ -36,16 +36,20 @@ Public Class InstallTests
     <Fact>
     Public Sub Install_CopiesRegistersAndMakesTheShortcut_AndAgainChangesNothing()
         Dim sRoot As String = NewPlace()
-        Dim sFolder As String = Path.Combine(sRoot, "reader")
+        Dim sFolder As String = Path.Combine(sRoot, "my reader")
         Directory.CreateDirectory(sFolder)
         File.WriteAllText(Path.Combine(sFolder, "zxing.dll"), "")
         ModThis.sAppStart = Path.Combine(sRoot, "downloads")
+        ' The mark of a downloaded file, a stream that the copy drops.
+        Dim sMark As String = Path.Combine(sRoot, "C:", "XML365", "XML格式数电票阅读器.exe:Zone.Identifier")
+        File.WriteAllText(sMark, "[ZoneTransfer]")
 
         Assert.StartsWith("恭喜，已顺利安装", Install(sFolder))
         Assert.True(File.Exists(Path.Combine(sFolder, "InvoiceReader.exe")))
         Assert.True(File.Exists(Path.Combine(sFolder, "XML格式数电票阅读器.exe")))
         Assert.True(File.Exists(Path.Combine(sRoot, "C:", "XML365", "XML格式数电票阅读器.exe")))
-        Dim sCommand As String = sFolder & "\InvoiceReader.exe %1"
+        Assert.False(File.Exists(sMark))
+        Dim sCommand As String = """" & sFolder & "\InvoiceReader.exe"" ""%1"""
         Assert.Equal("XML.Document", RegValue("Software\Classes\.xml"))
         Assert.Equal("Inv.Document", RegValue("Software\Classes\.inv"))
         Assert.Equal(sCommand, RegValue("Software\Classes\XML.Document\Shell\Open\Command"))
