@@ -21,7 +21,7 @@ Module ModADS
     ''' </summary>
     Public Function Unlock4File(sDestiFile As String) As Integer
         Dim sADS As String
-        Dim blnADSExists As Short
+        Dim iADSExists As Short
         '文件可以存储多个数据流，
         Try
             System.IO.File.SetAttributes(sDestiFile, IO.FileAttributes.Normal)
@@ -32,7 +32,7 @@ Module ModADS
 
 
         sADS = sDestiFile & ":" & "Zone.Identifier"
-        blnADSExists = 0
+        iADSExists = 0
 
         '获取Zone.Identifier数据流的属性，不存在时返回-1
         If GetFileAttributes(sADS) = -1 Then    '数据流不存在时，尝试带:$DATA的名称
@@ -40,14 +40,14 @@ Module ModADS
             ' the one deleted.
             sADS += ":$DATA"
             If GetFileAttributes(sADS) >= 0 Then '属性不为负值，表示数据流存在
-                blnADSExists = 1
+                iADSExists = 1
             End If
         Else ' 如果数据流存在
-            blnADSExists = 1
+            iADSExists = 1
         End If
 
         '删掉数据流
-        If blnADSExists = 0 Then '数据流不存在
+        If iADSExists = 0 Then '数据流不存在
             Return 2
         End If
         If DeleteFile(sADS) Then

@@ -50,13 +50,13 @@ Module ModThis
 
         Dim iFound As Short = 0
         iStartedBrowser = 0 '先标记为0,Edge.exe
-        Dim sNameOfBrowser4IE() As Process
+        Dim BrowserList() As Process
         If Not String.IsNullOrEmpty(sName4IE) Then
-            sNameOfBrowser4IE = Process.GetProcessesByName(sName4IE)
-            If sNameOfBrowser4IE.Length > 0 Then
+            BrowserList = Process.GetProcessesByName(sName4IE)
+            If BrowserList.Length > 0 Then
                 ' The remembered browser name is searched first. Windows with no title are
                 ' skipped, and the title only has to contain sEndTitle.
-                For Each Process1 As Process In sNameOfBrowser4IE
+                For Each Process1 As Process In BrowserList
                     If Process1.MainWindowTitle.Length = 0 Then Continue For
 
                     If Process1.MainWindowTitle.Contains(sEndTitle) Then
@@ -195,8 +195,8 @@ Module ModThis
         ' The ID column is inserted at index 0, so PKeyIndex then counts it. It is named LID when
         ' the field list contains the text QID anywhere, so the two names never collide.
         If blnQID Then
-            Dim sID As New DataColumn
-            With sID
+            Dim dcID As New DataColumn
+            With dcID
                 .DataType = System.Type.GetType("System.Int32")
                 If sFieldNames.Contains("QID") Then
                     .ColumnName = "LID"
@@ -207,31 +207,31 @@ Module ModThis
                 .Unique = blnAutoID
                 .AutoIncrement = blnAutoID
             End With
-            dt.Columns.Add(sID)
+            dt.Columns.Add(dcID)
         End If
         If String.IsNullOrEmpty(sFieldNames) Then
             sFieldNames = "Item" & sDelimiter & "F1"
         End If
         Dim dcArray As String() = sFieldNames.Split(sDelimiter)
         If Not String.IsNullOrEmpty(sDataType) Then iDataLen = sDataType.Length
-        Dim [cType] As Char
-        If iDataLen = 1 Then [cType] = sDataType
+        Dim cDataType As Char
+        If iDataLen = 1 Then cDataType = sDataType
         Dim i As Integer
         For i = 0 To UBound(dcArray)
             If dcArray(i).Length < 1 Then Continue For
 
-            Dim sColumn As New DataColumn
-            With sColumn
+            Dim dcColumn As New DataColumn
+            With dcColumn
                 If iDataLen > 0 Then
                     Try
                         If iDataLen > 1 Then
                             If i < iDataLen Then
-                                [cType] = sDataType.Substring(i, 1)
+                                cDataType = sDataType.Substring(i, 1)
                             Else
-                                [cType] = "@"c
+                                cDataType = "@"c
                             End If
                         End If
-                        Select Case [cType]
+                        Select Case cDataType
                             Case "@"c, "0"c, "G"c
                                 .DataType = System.Type.GetType("System.String")
                             Case "#"c, "1"c
@@ -259,7 +259,7 @@ Module ModThis
                 .ReadOnly = False
                 .Unique = False
             End With
-            dt.Columns.Add(sColumn)
+            dt.Columns.Add(dcColumn)
         Next
         If PKeyIndex > -1 Then
             Dim pk(0) As DataColumn
@@ -273,8 +273,8 @@ Module ModThis
     ''' fixed when the column is made. An unknown sType leaves a String column with no default.
     ''' </summary>
     Public Sub Append1Column(ByRef dt As DataTable, sFldName As String, Optional sType As String = "#", Optional sDefault As String = "")
-        Dim sColumn As New DataColumn
-        With sColumn
+        Dim dcColumn As New DataColumn
+        With dcColumn
             .ColumnName = sFldName
             .ReadOnly = False
             .Unique = False
@@ -307,7 +307,7 @@ Module ModThis
                     End If
             End Select
         End With
-        dt.Columns.Add(sColumn)
+        dt.Columns.Add(dcColumn)
     End Sub
     ''' <summary>
     ''' Returns 1 once sPath4db is set and 0 when the folder cannot be created. A path from settings
@@ -410,10 +410,7 @@ Module ModThis
 
         Dim ii As Integer
 
-        Dim dctNewContextMenu As ContextMenuStrip
-
-        dctNewContextMenu = ContextMenu1
-        With dctNewContextMenu
+        With ContextMenu1
             .Items.Clear()
             For ii = 0 To upper1
                 .Items.Add(sSplitArray(ii))
@@ -473,16 +470,16 @@ Module ModThis
     ''' name "TaxBrowser".
     ''' </summary>
     Public Function GetProcessIDof(sKeyWord As String) As Integer
-        Dim sProcessName() As Process = Process.GetProcessesByName(sKeyWord)
-        If sProcessName.Length = 0 AndAlso sKeyWord = "eTax365" Then
+        Dim ProcessList() As Process = Process.GetProcessesByName(sKeyWord)
+        If ProcessList.Length = 0 AndAlso sKeyWord = "eTax365" Then
             sKeyWord = "TaxBrowser"
-            sProcessName = Process.GetProcessesByName(sKeyWord)
-            If sProcessName.Length = 0 Then
+            ProcessList = Process.GetProcessesByName(sKeyWord)
+            If ProcessList.Length = 0 Then
                 Return 0
             End If
         End If
         Dim ii As Integer = 0
-        For Each ProcessOne As Process In sProcessName
+        For Each ProcessOne As Process In ProcessList
             ii = ProcessOne.Id
         Next
         Return ii
