@@ -51,8 +51,8 @@ Public Class Form1
                 iPos = txtAll.IndexOf(".exe")
                 If iPos > 0 Then
                     txtAll = txtAll.Substring(iPos + 5).Trim.Trim(Chr(34))
-                    If txtAll.Contains(Chr(10)) Then txtAll = txtAll.Replace(Chr(10), "")
-                    If txtAll.Contains(Chr(13)) Then txtAll = txtAll.Replace(Chr(13), "")
+                    If txtAll.Contains(vbLf) Then txtAll = txtAll.Replace(vbLf, "")
+                    If txtAll.Contains(vbCr) Then txtAll = txtAll.Replace(vbCr, "")
                     If txtAll.Length > 6 Then sFileName = txtAll
                 End If
             End If
@@ -196,7 +196,7 @@ SkipDownload:
         If iLoaded = 0 Then
             Close() : Dispose()
         ElseIf iLoaded = 1 Then
-            Me.Text = "bravaLix 数电票阅读器 (Version 1.62)"
+            Me.Text = "bravaLix 数电票阅读器 (Version " & sMyVer & ")"
             iLoaded = 2
         End If
     End Sub
@@ -210,7 +210,7 @@ SkipDownload:
             .Q_Job = 10
             .Q_Folder = ""
             .ShowDialog()
-            If .DialogResult = 1 Then
+            If .DialogResult = DialogResult.OK Then
                 txtFN = .Q_FileName
             End If
             .Dispose()
@@ -220,8 +220,7 @@ SkipDownload:
     End Sub
 
     Private Function CheckFiling2Show() As Int16
-        Dim iC As Int16 = GetFilesLocation()
-        If iC < 1 Then Return 0
+        If GetFilesLocation() < 1 Then Return 0
 
         Dim txtTmp As String = sPath4db & "My" & Today.Year.ToString & ".tbl"
         If Not My.Computer.FileSystem.FileExists(txtTmp) Then
@@ -273,7 +272,7 @@ SkipDownload:
             End With
         Else
             With FrmMain
-                If String.IsNullOrEmpty(sFileName) Then .Q_Job = 1 Else .Q_Job = 1
+                .Q_Job = 1
                 .Q_FileAddress = sFileName
                 .ShowDialog()
                 .Dispose()
@@ -438,21 +437,21 @@ SkipDownload:
         If String.IsNullOrEmpty(sDesk) Then sDesk = My.Computer.FileSystem.SpecialDirectories.Desktop
         Dim iPos As Int32 = sTargetApp.LastIndexOf("\")
         Dim sAppName As String = sTargetApp.Substring(iPos + 1)
-        Dim sPathDn As String = sTargetApp.Substring(0, iPos)
+        Dim sTargetFolder As String = sTargetApp.Substring(0, iPos)
         If sAppName.EndsWith(".exe") Then
             Dim iLen As Int32 = sAppName.Length
             sAppName = sAppName.Substring(0, iLen - 4)
         End If
         If Not My.Computer.FileSystem.FileExists(sDesk & "\" & sAppName & ".lnk") Then
             Dim objShell As Object = CreateObject("WScript.Shell")
-            On Error GoTo SkipCreatShortCut
+            On Error GoTo SkipCreateShortcut
             Dim objShortcut As Object = objShell.CreateShortcut(sDesk & "\" & sAppName & ".lnk")
             objShortcut.TargetPath = sTargetApp
-            objShortcut.WorkingDirectory = sPathDn
+            objShortcut.WorkingDirectory = sTargetFolder
             objShortcut.Save()
             objShortcut = Nothing
         End If
-SkipCreatShortCut:
+SkipCreateShortcut:
     End Sub
 
 End Class
