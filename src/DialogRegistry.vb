@@ -84,10 +84,8 @@ Public Class DialogRegistry
         Dim sProgID As String = "Inv.Document"
         Dim sDESC As String = "XML格式数电票"
         Dim sExeName As String = "InvoiceReader.exe"
-        ' This local hides the field of the same name. It is 1 for .xml and 2 for any other
-        ' extension, and it only gates the .ofd step.
-        Dim iResult As Int16 = 2
-        Dim sDocGUID As String
+        ' 1 for .xml and 2 for any other extension; it only gates the .ofd step.
+        Dim iExtType As Int16 = 2
         Dim iStep As Int16 = 0
         ' iDone values: 0 means nothing was written, 1 means a key or value was written, and 2
         ' means the Shell key exists and its command still has to be checked.
@@ -98,11 +96,8 @@ Public Class DialogRegistry
             Case ".xml"
                 sProgID = "XML.Document"
                 sDESC = "XML文件或数电票"
-                iResult = 1
+                iExtType = 1
         End Select
-
-        ' sDocGUID holds the application folder, and every path below is built from it.
-        sDocGUID = sPath4App
 
         Try
             ' App Paths lets the shell find InvoiceReader.exe by name. Its default value is the
@@ -126,13 +121,13 @@ Public Class DialogRegistry
 
         If xKey.OpenSubKey(sExeName) Is Nothing Then
             Dim tempKey As RegistryKey = xKey.CreateSubKey(sExeName)
-            tempKey.SetValue("", sDocGUID + "\" + sExeName)
-            tempKey.SetValue("Path", sDocGUID + "\")
+            tempKey.SetValue("", sPath4App + "\" + sExeName)
+            tempKey.SetValue("Path", sPath4App + "\")
             tempKey.Close()
         Else
             With xKey.OpenSubKey(sExeName, True)
-                .SetValue("", sDocGUID + "\" + sExeName)
-                .SetValue("Path", sDocGUID + "\")
+                .SetValue("", sPath4App + "\" + sExeName)
+                .SetValue("Path", sPath4App + "\")
                 .Close()
             End With
         End If
@@ -145,7 +140,7 @@ Public Class DialogRegistry
         If xKey.OpenSubKey(sProgID) Is Nothing Then
             Dim tempKey As RegistryKey = xKey.CreateSubKey(sProgID)
             tempKey.SetValue("", sDESC)
-            tempKey.CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", """" + sDocGUID + "\" + sExeName + """ ""%1""")
+            tempKey.CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", """" + sPath4App + "\" + sExeName + """ ""%1""")
             iDone = 1
         Else
             With xKey.OpenSubKey(sProgID, True)
@@ -161,7 +156,7 @@ Public Class DialogRegistry
                     End If
                 End If
                 If .OpenSubKey("Shell") Is Nothing Then
-                    .CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", """" + sDocGUID + "\" + sExeName + """ ""%1""")
+                    .CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command").SetValue("", """" + sPath4App + "\" + sExeName + """ ""%1""")
                     iDone = 1
                 Else
                     iDone = 2
@@ -172,14 +167,14 @@ Public Class DialogRegistry
                 Try
                     With xKey.OpenSubKey(sProgID, True).CreateSubKey("Shell").CreateSubKey("Open").CreateSubKey("Command")
                         If .GetValue("") Is Nothing Then
-                            .SetValue("", """" + sDocGUID + "\" + sExeName + """ ""%1""")
+                            .SetValue("", """" + sPath4App + "\" + sExeName + """ ""%1""")
                         Else
                             ' If the command already contains this exe's full path, quoted, it is
                             ' left as it is and iDone is set to 0.
-                            If .GetValue("").ToString.Contains("""" + sDocGUID + "\" + sExeName + """") Then
+                            If .GetValue("").ToString.Contains("""" + sPath4App + "\" + sExeName + """") Then
                                 iDone = 0
                             Else
-                                .SetValue("", """" + sDocGUID + "\" + sExeName + """ ""%1""")
+                                .SetValue("", """" + sPath4App + "\" + sExeName + """ ""%1""")
                             End If
                         End If
                         .Close()
@@ -245,7 +240,7 @@ Public Class DialogRegistry
         iStep = 10
 
         ' Only non-.xml calls with iExtra > 0 reach this step. Its result is not used.
-        If iResult = 2 And iExtra > 0 Then
+        If iExtType = 2 And iExtra > 0 Then
             Try2OpenWithProgID(".ofd")
         End If
 
@@ -292,7 +287,7 @@ Public Class DialogRegistry
             Else
                 ' The key was just created together with OpenWithProgids, so no further checks are
                 ' needed.
-                GoTo Part6
+                GoTo CloseKey
             End If
         End If
 
@@ -323,7 +318,7 @@ Public Class DialogRegistry
             End If
             xKey.SetValue(sProgID, byteArray, kindProgID)
         End If
-Part6:
+CloseKey:
         xKey.Close()
         Try2OpenWithProgID = iStep
     End Function
@@ -391,7 +386,7 @@ Part6:
                 RegisterFileType4OFD0 = iStep
                 Exit Function
             Else
-                GoTo Part6
+                GoTo CloseKey
             End If
         End If
 
@@ -413,7 +408,7 @@ Part6:
             sCmdLine = xKey.OpenSubKey("OpenWithProgids").GetValue(sProgID, "N")
         End If
 
-Part6:
+CloseKey:
         xKey.Close()
         SHChangeNotify(&H8000000, &H1000, IntPtr.Zero, IntPtr.Zero)
         RegisterFileType4OFD0 = iStep
@@ -471,7 +466,7 @@ Part6:
                     RegisterThisApplication0 = 0
                     Exit Function
                 Else
-                    GoTo Part6
+                    GoTo CheckCommand
                 End If
             End If
 
@@ -501,7 +496,7 @@ Part6:
         Else
             iStep = 5
         End If
-Part6:
+CheckCommand:
 
         If xKey.OpenSubKey("shell\open\command") Is Nothing Then
 
