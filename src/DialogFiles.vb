@@ -64,7 +64,6 @@ Public Class DialogFiles
                 MsgBox("您需要选择一个文件", MsgBoxStyle.Information)
                 Return
             End If
-            Dim itemx As ListViewItem = Me.ListView1.SelectedItems(0)
             ' Trim removes the leading space that ShowFiles adds to every name. Without it
             ' Q_FileName would contain a space.
             sChosen = Me.ListView1.SelectedItems(0).SubItems(0).Text.Trim
@@ -99,41 +98,41 @@ Public Class DialogFiles
         If iJob = 2 Then sExt = "xml"
         If iJob = 3 Then sExt = "xls"
 
-        Dim vFiles1, vFiles2, vFiles3, vFiles5, vFiles As ObjectModel.ReadOnlyCollection(Of String)
+        Dim vFiles As ObjectModel.ReadOnlyCollection(Of String)
         Dim saFiles() As String
         Dim iCount, i As Integer
         If iJob = 3 Then
-            vFiles1 = My.Computer.FileSystem.GetFiles(sFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, New String() {"*.xls", "*.xlsx"})
-            iCount = vFiles1.Count
+            vFiles = My.Computer.FileSystem.GetFiles(sFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, New String() {"*.xls", "*.xlsx"})
+            iCount = vFiles.Count
             If iCount > 0 Then
                 ReDim saFiles(iCount - 1)
-                vFiles1.CopyTo(saFiles, 0)
+                vFiles.CopyTo(saFiles, 0)
             End If
-            vFiles1 = Nothing
+            vFiles = Nothing
         ElseIf iJob = 10 Then
-            vFiles2 = My.Computer.FileSystem.GetFiles(sFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, New String() {"*.inv", "*.xml"})
-            iCount = vFiles2.Count
+            vFiles = My.Computer.FileSystem.GetFiles(sFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, New String() {"*.inv", "*.xml"})
+            iCount = vFiles.Count
             If iCount > 0 Then
                 ReDim saFiles(iCount - 1)
-                vFiles2.CopyTo(saFiles, 0)
+                vFiles.CopyTo(saFiles, 0)
             End If
-            vFiles2 = Nothing
+            vFiles = Nothing
         ElseIf iJob = 8 Then
-            vFiles3 = My.Computer.FileSystem.GetFiles(sFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, New String() {"*.*"})
-            iCount = vFiles3.Count
+            vFiles = My.Computer.FileSystem.GetFiles(sFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, New String() {"*.*"})
+            iCount = vFiles.Count
             If iCount > 0 Then
                 ReDim saFiles(iCount - 1)
-                vFiles3.CopyTo(saFiles, 0)
+                vFiles.CopyTo(saFiles, 0)
             End If
-            vFiles3 = Nothing
+            vFiles = Nothing
         ElseIf iJob = 15 Then
-            vFiles5 = My.Computer.FileSystem.GetFiles(sFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, New String() {"*.jpg", "*.png"})
-            iCount = vFiles5.Count
+            vFiles = My.Computer.FileSystem.GetFiles(sFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, New String() {"*.jpg", "*.png"})
+            iCount = vFiles.Count
             If iCount > 0 Then
                 ReDim saFiles(iCount - 1)
-                vFiles5.CopyTo(saFiles, 0)
+                vFiles.CopyTo(saFiles, 0)
             End If
-            vFiles5 = Nothing
+            vFiles = Nothing
         Else
             vFiles = My.Computer.FileSystem.GetFiles(sFolder, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, New String() {"*." & sExt})
             iCount = vFiles.Count
@@ -156,25 +155,25 @@ Public Class DialogFiles
             Me.LabelMsg.Text = "共 " & iCount.ToString & " 个文件"
         End If
         If iJob = 0 Then dtList = dtShow.Clone
-        Dim iOld As Integer = 0, iTmp As Integer = 0
+        Dim iOld As Integer = 0, iSkipped As Integer = 0
         Dim iShow As Short = 0
         ' Offset of the bare file name inside the full path. For "C:\Inv" it is 6 + 1 = 7, and for
         ' "C:\" it stays 3.
         Dim iLen As Integer = Me.sFolder.Length
         If sFolder.EndsWith("\") = False Then iLen += 1
-        Dim sSize As String, dLenght As Double, dt1 As DateTime, iDiff As Integer
+        Dim sSize As String, dLength As Double, dt1 As DateTime, iDiff As Integer
         With My.Computer.FileSystem
             For i = 0 To iCount - 1
                 ' The test is on the file name, so a "~" in the folder skips no file. Skipped files
                 ' are taken off the count below.
                 If saFiles(i).Substring(iLen).Contains("~") Then
-                    iTmp += 1
+                    iSkipped += 1
                 Else
 
                     ' Size is rounded up to whole KB. 1500 bytes gives 2 KB, 1234567 bytes gives
                     ' "1,206 KB", and an empty file gives "0 KB".
-                    dLenght = .GetFileInfo(saFiles(i)).Length / 1024
-                    sSize = Format(CInt(Math.Ceiling(dLenght)), "#,##0") & " KB"
+                    dLength = .GetFileInfo(saFiles(i)).Length / 1024
+                    sSize = Format(CInt(Math.Ceiling(dLength)), "#,##0") & " KB"
                     dt1 = .GetFileInfo(saFiles(i)).LastWriteTime
                     ' Whole days since the last write, negative for future times. It is stored in
                     ' the PTYPE column, which the view sorts by first.
@@ -184,7 +183,7 @@ Public Class DialogFiles
                 End If
             Next i
         End With
-        If iTmp > 0 Then iCount -= iTmp
+        If iSkipped > 0 Then iCount -= iSkipped
         If iJob = 0 Then
             iCount -= iOld
             If iOld > 0 Then
@@ -374,7 +373,6 @@ Public Class DialogFiles
 
 
     Private Sub TreeView1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles TreeView1.Click
-        Dim nodeCurrent As TreeNode = Me.TreeView1.SelectedNode
     End Sub
 
 
@@ -407,7 +405,6 @@ Public Class DialogFiles
     End Sub
 
     Private Sub TreeView2_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles TreeView2.DoubleClick
-        Dim j As Integer = Me.TreeView2.Nodes.Count
     End Sub
 
     Private Sub TreeView2_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeView2.AfterSelect
@@ -464,25 +461,25 @@ Public Class DialogFiles
         Dim sName As String = ""
         Dim cDriv As Char = Chr(0)
         Dim i As Integer
-        Dim iDriverType As Integer
+        Dim iDriveType As Integer
         Dim enumDrives As ObjectModel.ReadOnlyCollection(Of DriveInfo) = My.Computer.FileSystem.Drives
         Dim iCount As Integer = enumDrives.Count
         For i = 0 To iCount - 1
-            iDriverType = enumDrives.Item(i).DriveType
+            iDriveType = enumDrives.Item(i).DriveType
             cDriv = enumDrives.Item(i).Name.Substring(0, 1)
-            If iDriverType = DriveType.Fixed Then
+            If iDriveType = DriveType.Fixed Then
                 Dim newNode As New System.Windows.Forms.TreeNode("本地磁盘(" & cDriv & ":)")
                 newNode.Name = "F" & cDriv
                 newNode.ImageIndex = 3
                 newNode.SelectedImageIndex = 3
                 Me.TreeView1.Nodes.Add(newNode)
-            ElseIf iDriverType = DriveType.Network Then
+            ElseIf iDriveType = DriveType.Network Then
                 Dim newNode As New System.Windows.Forms.TreeNode(cDriv & ":(网络硬盘)")
                 newNode.Name = "N" & cDriv
                 newNode.ImageIndex = 7
                 newNode.SelectedImageIndex = 7
                 Me.TreeView1.Nodes.Add(newNode)
-            ElseIf iDriverType = DriveType.Removable Then
+            ElseIf iDriveType = DriveType.Removable Then
                 sName = enumDrives.Item(i).DriveType.ToString
                 Dim newNode As New System.Windows.Forms.TreeNode(cDriv & ":(" & sName & ")")
                 newNode.Name = "R" & cDriv
@@ -528,7 +525,7 @@ Public Class DialogFiles
     Private Function PaintTV2(ByVal iClear As Short) As Short
         Dim vFolder As ObjectModel.ReadOnlyCollection(Of String)
         Dim saFolder() As String
-        Dim i, iTmp As Integer, bR As Short = 0, nOld As Integer = nSub
+        Dim i, iSkipped As Integer, bR As Short = 0, nOld As Integer = nSub
         nSub = 0
         Try
             vFolder = My.Computer.FileSystem.GetDirectories(sFolder)
@@ -549,11 +546,11 @@ Public Class DialogFiles
             Me.TreeView2.Nodes.Clear()
             Dim iLen As Integer = sFolder.Length
             If sFolder.EndsWith("\") = False Then iLen += 1
-            iTmp = 0
+            iSkipped = 0
             For i = 0 To nSub - 1
                 ' Folders whose names start with "$" are not shown and are taken off nSub.
                 If saFolder(i).Substring(iLen).StartsWith("$") Then
-                    iTmp += 1
+                    iSkipped += 1
                 Else
                     Dim nodeNewX As New System.Windows.Forms.TreeNode("P" & i.ToString)
                     nodeNewX.Text = saFolder(i).Substring(iLen)
@@ -564,7 +561,7 @@ Public Class DialogFiles
             Next i
         End If
 
-        nSub -= iTmp
+        nSub -= iSkipped
         Return 2
     End Function
 
@@ -648,24 +645,24 @@ Public Class DialogFiles
     Private Sub ListView1_ColumnClick(sender As Object, e As ColumnClickEventArgs) Handles ListView1.ColumnClick
         ' Static state: 0 is the view order, 1 is name ascending and 2 is name descending. These
         ' match the SortOrder values, and 3 - n toggles between 1 and 2.
-        Static nSortColumn As Short = 0
+        Static nSortOrder As Short = 0
 
         ' Determine what the last sort order was and change it.
         Select Case e.Column
             Case 0 ' lvwFilename
-                Select Case nSortColumn
+                Select Case nSortOrder
                     Case 0
                         Me.ListView1.Sorting = SortOrder.Ascending
-                        nSortColumn = 1
+                        nSortOrder = 1
                     Case Else
-                        nSortColumn = 3 - nSortColumn
-                        Me.ListView1.Sorting = nSortColumn
+                        nSortOrder = 3 - nSortOrder
+                        Me.ListView1.Sorting = nSortOrder
                 End Select
             ' The date column restores the view order by rebuilding the list. Other columns do
             ' nothing.
             Case 1 ' lvwModified
-                If nSortColumn = 0 Then Return
-                nSortColumn = 0
+                If nSortOrder = 0 Then Return
+                nSortOrder = 0
                 Me.ListView1.Sorting = SortOrder.None
                 SetListViewFromDataview()
         End Select
@@ -676,7 +673,6 @@ Public Class DialogFiles
         Dim i As Integer, iCnt As Integer = Me.dvShow.Count
         Dim oRecord As DataRowView
         Dim sModified As String, sName As String, iB As Integer
-        Dim nuS As ListViewItem.ListViewSubItemCollection
         With Me.ListView1
             .BeginUpdate()
             .Items.Clear()
@@ -688,9 +684,7 @@ Public Class DialogFiles
                 sName = oRecord.Item(1)
                 Dim item As ListViewItem = .Items.Add(sName)
                 item.SubItems.Add(sModified)
-                nuS = item.SubItems
-
-                nuS.Add(oRecord.Item(3))
+                item.SubItems.Add(oRecord.Item(3))
                 If iJob = 0 Then
                     item.ImageIndex = 2
                 Else
