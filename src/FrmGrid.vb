@@ -125,8 +125,8 @@ Public Class FrmGrid
         End Set
     End Property
     Public WriteOnly Property Q_HilightFldVal() As Integer
-        Set(ByVal sFldVal As Integer)
-            iCatVal = sFldVal
+        Set(ByVal iFldVal As Integer)
+            iCatVal = iFldVal
         End Set
     End Property
     Public WriteOnly Property Q_Column2SumUp() As String
@@ -244,17 +244,16 @@ Public Class FrmGrid
         With DataGridView1
             ' Any auto-size mode is dropped after binding. Widths are computed once and the user
             ' can then resize freely.
-            If .AutoSizeColumnsMode > 1 Then
+            If .AutoSizeColumnsMode > DataGridViewAutoSizeColumnsMode.None Then
                 .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
             End If
         End With
     End Sub
 
-    Private Sub Dialog1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmGrid_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim iCountryCol As Integer
+        Dim iQEDCol As Integer
         Dim c As Integer
-        Dim i As Integer
         Dim j As Integer
         Dim sa() As String
         Dim s As String
@@ -288,7 +287,7 @@ Public Class FrmGrid
 
         iColCheckBox = -1
         nCol = dtList.Columns.Count - 1
-        iCountryCol = 0
+        iQEDCol = 0
 
         ReDim iDataType(nCol)
 
@@ -307,9 +306,9 @@ Public Class FrmGrid
                     Case "System.Boolean" : iDataType(c) = 5
                     Case Else : iDataType(c) = 0
                 End Select
-                If iCountryCol < 1 Then
+                If iQEDCol < 1 Then
                     ' Only a QED column after column 0 is recorded and later hidden.
-                    If .Columns(c).ColumnName.Equals("QED") Then iCountryCol = c
+                    If .Columns(c).ColumnName.Equals("QED") Then iQEDCol = c
                 End If
             Next
         End With
@@ -319,7 +318,7 @@ Public Class FrmGrid
         Else
             ' Titles are tab-separated, one per column. Columns past the last title or with a
             ' blank title are hidden.
-            sa = sTableTitles.Split(Chr(9))
+            sa = sTableTitles.Split(vbTab)
             j = UBound(sa)
             blnTitles = True
         End If
@@ -367,7 +366,7 @@ Public Class FrmGrid
             End If
 
 
-            If iCountryCol > 0 Then .Columns(iCountryCol).Visible = False
+            If iQEDCol > 0 Then .Columns(iQEDCol).Visible = False
 
             For c = 0 To UBound(iDataType)
                 If blnTitles Then
@@ -465,9 +464,8 @@ Public Class FrmGrid
             Else
                 ' This is the whole-table total, not the filtered view. It is kept in dblAmtSum so
                 ' the label can return to it when the selection shrinks.
-                Dim dblSum As Double = dtList.Compute("Sum(" & sColSum & ")", "")
-                dblAmtSum = dblSum
-                LabelAmt.Text = "Count: " & dtList.Rows.Count.ToString & "   Sum: " & FormatNumber(dblSum, 2)
+                dblAmtSum = dtList.Compute("Sum(" & sColSum & ")", "")
+                LabelAmt.Text = "Count: " & dtList.Rows.Count.ToString & "   Sum: " & FormatNumber(dblAmtSum, 2)
             End If
             LabelAmt.Visible = True
         End If
@@ -500,14 +498,11 @@ Public Class FrmGrid
     ''' </summary>
     Private Sub CheckAll_CheckedChanged(sender As Object, e As EventArgs) Handles CheckAll.CheckedChanged
         Dim blnChecked As Boolean
-        Dim dt As DataTable
         If iLoaded >= 1 Then
-            blnChecked = IIf(CheckAll.Checked, True, False)
-            dt = dtList
-            For Each dr As DataRow In dt.Rows
+            blnChecked = CheckAll.Checked
+            For Each dr As DataRow In dtList.Rows
                 dr(iColCheckBox) = blnChecked
             Next
-            dt = Nothing
             CheckNext5.Checked = blnChecked
         End If
 
@@ -572,15 +567,15 @@ Public Class FrmGrid
                     Cancel_Button.PerformClick()
 
 
-                Case 48 To 57 '数字
+                Case Keys.D0 To Keys.D9 '数字
                     iAscii = e.KeyCode
-                Case 65 To 90 '英文字母
+                Case Keys.A To Keys.Z '英文字母
                     iAscii = e.KeyCode
 
-                ' Keypad digits map to digit characters. For example, NumPad7 (103) becomes 55,
-                ' which is "7".
-                Case 96 To 105 '小键盘的数字
-                    iAscii = e.KeyCode - 96 + 48
+                ' Keypad digits map to digit characters. For example, NumPad7 becomes D7, which is
+                ' "7".
+                Case Keys.NumPad0 To Keys.NumPad9 '小键盘的数字
+                    iAscii = e.KeyCode - Keys.NumPad0 + Keys.D0
 
                 Case Keys.Space
                     ' When the current cell is the checkbox column itself, the grid toggles it
@@ -745,7 +740,7 @@ Public Class FrmGrid
 
     End Sub
     Private Sub DataGridView1_SelectionChanged(sender As Object, e As EventArgs) Handles DataGridView1.SelectionChanged
-        Dim i As Integer, iA As Integer, lngTopRow As Integer, lngThisRow As Integer, iCount As Integer
+        Dim i As Integer, lngTopRow As Integer, lngThisRow As Integer, iCount As Integer
         Dim blnSelect As Boolean
 
         If iLoaded >= 1 Then
@@ -785,7 +780,7 @@ Public Class FrmGrid
     ''' </summary>
     Private Sub ShowSelectedSum(Optional sFldName As String = "")
         Dim iCount As Integer, iA As Integer, iCol As Integer
-        Dim iAdd As Double = 0
+        Dim dblAdd As Double = 0
         If String.IsNullOrEmpty(sFldName) Then
             With DataGridView1.SelectedCells
                 iCount = .Count
@@ -794,7 +789,7 @@ Public Class FrmGrid
                     Select Case iDataType(iCol)
                         Case 1, 2
                             If Not IsDBNull(.Item(iA).Value) Then
-                                iAdd += .Item(iA).Value
+                                dblAdd += .Item(iA).Value
                             End If
                         Case Else
                             iCount = 0
@@ -808,7 +803,7 @@ Public Class FrmGrid
                 iCount = .Count
                 If iCount >= 1 Then
                     For iA = 0 To iCount - 1
-                        iAdd += .Item(iA).Cells(sFldName).Value
+                        dblAdd += .Item(iA).Cells(sFldName).Value
                     Next
                 End If
             End With
@@ -824,7 +819,7 @@ Public Class FrmGrid
             End If
 
         Else
-            LabelAmt.Text = "Count: " & iCount.ToString & "   Sum: " & FormatNumber(iAdd, 2)
+            LabelAmt.Text = "Count: " & iCount.ToString & "   Sum: " & FormatNumber(dblAdd, 2)
         End If
     End Sub
 
@@ -900,11 +895,11 @@ Public Class FrmGrid
     Private Function CheckValid(Optional TargetRow As Integer = -1) As Integer
         Dim iR As Integer
         Dim i As Integer
-        Dim iTotalRows As Integer, iTotalCol As Integer, iErrCount As Integer, iCol As Integer
-        Dim SearchStr As String, DataSource As DataView
+        Dim iRow As Integer, iLastCol As Integer, iErrCount As Integer, iCol As Integer
+        Dim sColName As String, dvLimit As DataView
         Dim s As String, sa() As String
-        Dim cc3 As String, j As Integer
-        Dim blnErr As Boolean
+        Dim sLast As String, j As Integer
+        Dim blnValid As Boolean
         Dim objStyle As DataGridViewCellStyle
 
 
@@ -912,17 +907,17 @@ Public Class FrmGrid
         iR = dtLimit.Rows.Count - 1
         If iR < 0 Then Return 0
 
-        DataSource = dtLimit.DefaultView
-        cc3 = ""
+        dvLimit = dtLimit.DefaultView
+        sLast = ""
         s = ""
-        blnErr = False
+        blnValid = False
         iErrCount = 0
         objStyle = New DataGridViewCellStyle With {.BackColor = Color.Orange,
                                                    .ForeColor = Color.Black}
 
         ' Rows are read from the view, in the order and filter that the grid shows them.
         With dtList.DefaultView
-            iTotalCol = .Table.Columns.Count - 1
+            iLastCol = .Table.Columns.Count - 1
             j = 0
             ' With no TargetRow every row is checked. Otherwise only that row is checked, and only
             ' then are passing cells reset to the regular style.
@@ -932,42 +927,42 @@ Public Class FrmGrid
                 j = TargetRow
                 iR = TargetRow
             End If
-            For iCol = 0 To iTotalCol
-                SearchStr = .Table.Columns(iCol).ColumnName
+            For iCol = 0 To iLastCol
+                sColName = .Table.Columns(iCol).ColumnName
                 ' Allowed values come from the dtLimit rows whose Type equals this column name,
                 ' with the value in their second column. Columns with no such rows are not
                 ' checked. The filter stays set on dtLimit.DefaultView after the function returns.
-                DataSource.RowFilter = "Type='" & SearchStr & "'"
-                i = DataSource.Count - 1
+                dvLimit.RowFilter = "Type='" & sColName & "'"
+                i = dvLimit.Count - 1
                 If i > -1 Then
                     ReDim sa(i)
-                    For iTotalRows = 0 To i
-                        sa(iTotalRows) = DataSource.Item(iTotalRows).Item(1)
+                    For iRow = 0 To i
+                        sa(iRow) = dvLimit.Item(iRow).Item(1)
                     Next
-                    cc3 = ""
-                    blnErr = False
-                    For iTotalRows = j To iR
-                        s = .Item(iTotalRows).Item(iCol).ToString
+                    sLast = ""
+                    blnValid = False
+                    For iRow = j To iR
+                        s = .Item(iRow).Item(iCol).ToString
                         If String.IsNullOrEmpty(s) Then
-                            blnErr = True
+                            blnValid = True
                         Else
-                            ' cc3 holds the last value looked up. A run of equal values therefore
+                            ' sLast holds the last value looked up. A run of equal values therefore
                             ' reuses the previous result instead of searching sa again.
-                            If Not s.Equals(cc3) Then
+                            If Not s.Equals(sLast) Then
                                 i = Array.IndexOf(sa, s)
-                                ' blnErr is True when the value was found in the allowed list.
+                                ' blnValid is True when the value was found in the allowed list.
                                 ' True keeps the cell as it is; False paints it orange and counts
                                 ' it. An empty cell also sets it True, so blanks always pass.
-                                blnErr = IIf(i < 0, False, True)
-                                cc3 = s
+                                blnValid = i >= 0
+                                sLast = s
                             End If
                         End If
 
-                        If blnErr Then
+                        If blnValid Then
                             ' The view row index is the grid row index.
-                            If TargetRow > -1 Then DataGridView1.Rows(iTotalRows).Cells(iCol).Style = instanceRegularStyle
+                            If TargetRow > -1 Then DataGridView1.Rows(iRow).Cells(iCol).Style = instanceRegularStyle
                         Else
-                            DataGridView1.Rows(iTotalRows).Cells(iCol).Style = objStyle
+                            DataGridView1.Rows(iRow).Cells(iCol).Style = objStyle
                             iErrCount += 1
                         End If
                     Next
