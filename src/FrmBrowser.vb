@@ -108,7 +108,7 @@ Public Class FrmBrowser
         Dim sSellerName As String
         Dim sSellerID As String = CStr(rst("VTAXID"))
         sSellerName = CStr(rst("VNAME"))
-        Dim sFontSize As Integer = 16   '正文文字字号 20200501
+        Dim iFontSize As Integer = 16   '正文文字字号 20200501
         Dim sB As New System.Text.StringBuilder
         ' A known source file name is used as the page title. Otherwise the title is built from
         ' the invoice code and number.
@@ -127,7 +127,7 @@ Public Class FrmBrowser
         sB.AppendLine()
         sB.Append("p.fill {color:#3B3131;text-align:left;}")
         sB.AppendLine()
-        sB.Append(".sp1 {color:#3B3131;font-size:" & sFontSize.ToString & "px;text-align:center;}")
+        sB.Append(".sp1 {color:#3B3131;font-size:" & iFontSize.ToString & "px;text-align:center;}")
         sB.AppendLine()
         sB.Append("td#tot2 {border-right: 1px solid #800000;text-align:center;color:#800000;}")
         sB.AppendLine()
@@ -143,13 +143,13 @@ Public Class FrmBrowser
         sB.AppendLine()
         sB.Append("table td.sright {color:#800000;text-align:right;}")
         sB.AppendLine()
-        sB.Append("table td.fill {color:#3B3131;font-size:" & sFontSize.ToString & "px;text-align:left;}")
+        sB.Append("table td.fill {color:#3B3131;font-size:" & iFontSize.ToString & "px;text-align:left;}")
         sB.AppendLine()
-        sB.Append("table td.fmiddle {color:#3B3131;font-size:" & sFontSize.ToString & "px;text-align:center;}")
+        sB.Append("table td.fmiddle {color:#3B3131;font-size:" & iFontSize.ToString & "px;text-align:center;}")
         sB.AppendLine()
-        sB.Append("table td.number {color:#3B3131;font-size:" & sFontSize.ToString & "px;text-align:right;}")
+        sB.Append("table td.number {color:#3B3131;font-size:" & iFontSize.ToString & "px;text-align:right;}")
         sB.AppendLine()
-        sB.Append("table td.rednum {color:red;font-size:" & sFontSize.ToString & "px;text-align:right;}")
+        sB.Append("table td.rednum {color:red;font-size:" & iFontSize.ToString & "px;text-align:right;}")
         sB.AppendLine()
         sB.Append("table td.stot {color:#800000;border-bottom: 1px solid #800000;text-align:center;}")
         sB.AppendLine()
@@ -211,7 +211,7 @@ Public Class FrmBrowser
         sB.Append("<td width=" & Chr(34) & "10%" & Chr(34))
         sB.Append("><p class=" & Chr(34) & "right" & Chr(34))
         ' When iTypeVer is above 2, code and number are joined into one 发票号码 line. Otherwise they
-        ' get separate 发票代码 and 发票号码 lines, and the value cell mirrors this at 357.
+        ' get separate 发票代码 and 发票号码 lines, and the value cell below mirrors this.
         If iTypeVer > 2 Then
             sB.Append(">发票号码：</p><p class=" & Chr(34) & "right" & Chr(34))
         Else
@@ -461,7 +461,7 @@ Public Class FrmBrowser
         Dim iColSpan As Integer = 4
         If iSpecialBiz = 20 Then : iColSpan = 2 : End If
         sB.Append("<td colspan=" & Chr(34) & iColSpan.ToString & Chr(34) & " class=" & Chr(34) & "fill" & Chr(34))
-        sB.Append(">" & HtmlText(sCapital) & "</td>" & Chr(9))
+        sB.Append(">" & HtmlText(sCapital) & "</td>" & vbTab)
         sB.AppendLine()
         sB.Append("<td class=" & Chr(34) & "sright" & Chr(34))
         sB.Append(">（小写）</td><td colspan=" & Chr(34) & "2" & Chr(34))

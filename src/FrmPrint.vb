@@ -6,26 +6,26 @@ Public Class FrmPrint
     End Sub
 
     Private Sub LabelWord_Click(sender As Object, e As EventArgs)
-        Dim sProcess As Process() = Process.GetProcessesByName("WINWORD")
-        Dim iProcessCount As Integer = sProcess.Length
-        Dim i_pID As Integer = 0
+        Dim ProcessList As Process() = Process.GetProcessesByName("WINWORD")
+        Dim iProcessCount As Integer = ProcessList.Length
+        Dim iPID As Integer = 0
         If iProcessCount > 0 Then
             ' Only the first Word process ID is kept. With none, activation falls back to the
             ' window title "Word".
-            i_pID = sProcess(0).Id
+            iPID = ProcessList(0).Id
         End If
 
-        Dim _objWord As Object
+        Dim objWord As Object
         Dim iRet As Short
         Try
             ' Attaches to an already running Word. It throws when none is running, so both failure
             ' paths give the same message.
-            _objWord = GetObject(, "Word.Application")
+            objWord = GetObject(, "Word.Application")
         Catch ex As Exception
             MsgBox("需要先打开Word文档", MsgBoxStyle.Information)
             Return
         End Try
-        If _objWord Is Nothing Then
+        If objWord Is Nothing Then
             MsgBox("需要先打开Word文档", MsgBoxStyle.Information)
             Return
         End If
@@ -34,7 +34,7 @@ Public Class FrmPrint
         iRet = 0
         Try
             '当Word文档静态页面设置修改时报错，一种情况是多个发票时，打印机不能设置
-            With _objWord.Documents.Add(DocumentType:=0).PageSetup
+            With objWord.Documents.Add(DocumentType:=0).PageSetup
                 .LineNumbering.Active = False
                 .Orientation = 0 'Word.WdOrientation.wdOrientPortrait
                 .TopMargin = 30
@@ -54,17 +54,17 @@ Public Class FrmPrint
         ' iRet stays 0 when any setting fails. Word is then shown but not brought to the front.
         If iRet = 0 Then
             '页面设置失败时，直接显示Word
-            _objWord.Visible = True
+            objWord.Visible = True
 
             Return
         End If
 
-        _objWord.Visible = True
+        objWord.Visible = True
 
         '转为前端
         Try
-            If i_pID > 0 Then
-                AppActivate(i_pID)
+            If iPID > 0 Then
+                AppActivate(iPID)
             Else
                 AppActivate("Word")
             End If
